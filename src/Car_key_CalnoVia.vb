@@ -42,6 +42,30 @@ Public Class Car_key_CalnoVia
     Private RRdoor As Integer
     Private Hood As Integer
     Private Trunk As Integer
+    ''' <summary>
+    ''' Seeds the settings file with its defaults, loads the lock icon and animation, numbers the
+    ''' doors as the game does and joins the handlers to the hook's events.
+    ''' </summary>
+    Public Sub New()
+        activated = ReadIniString("ACTIVE", "SETTINGS", "True")
+        closecover = ReadIniString("AUTO_CLOSE_ROOF", "SETTINGS", "False")
+        active = CBool(activated)
+        closedcover = CBool(closecover)
+        lockindicator = New Texture(File.ReadAllBytes(".\scripts\CarKeyAlarm\lock_indicator.png"))
+        lockaniset = New AnimationSet("car_key")
+        lockani = "press_key"
+        LFdoor = 0
+        RFdoor = 1
+        LRdoor = 2
+        RRdoor = 3
+        Hood = 4
+        Trunk = 5
+        AddHandler MyBase.KeyDown, AddressOf keyDown
+        AddHandler Tick, AddressOf general_tick
+        AddHandler ConsoleCommand, AddressOf console_CMD
+        AddHandler PerFrameDrawing, AddressOf GraphicsEventHandler
+    End Sub
+
     Private Declare Auto Function GetPrivateProfileString _
     Lib "Kernel32" Alias "GetPrivateProfileString" _
     (ByVal lpAppName As String, _
