@@ -121,8 +121,8 @@ Public Class Car_key_CalnoVia
         Dim soloutput = New DirectSoundOut()
         Dim soloutput2 = New DirectSoundOut()
 
-        ' mycarpos is refreshed only here, as the car position moved one Direction vector forward.
-        ' The lock icon and the GPS arrival check read this stored point.
+        ' mycarpos is refreshed here and on each find, as the car position moved one Direction
+        ' vector forward. The lock icon and the GPS arrival check read this stored point.
         If Exists(mycar) Then mycarpos = mycar.Position + mycar.Direction
 
         If Exists(mycar) Then
@@ -224,6 +224,11 @@ Public Class Car_key_CalnoVia
                 End If
             End If
         End If
+        ' Each press opens both wave files: release them, and the outputs on an early exit.
+        soloutput.Dispose()
+        soloutput2.Dispose()
+        loopStream.Dispose()
+        loopStream2.Dispose()
     End Sub
 
     ''' <summary>
@@ -234,6 +239,9 @@ Public Class Car_key_CalnoVia
 
         If phoneout = 1 Then
             If Exists(mycar) Then
+                mycarpos = mycar.Position + mycar.Direction
+                ' findcar is 1..2 while the last find's blip is up: remove it before the new one.
+                If findcar > 0 Then mycarblip.Delete()
                 mycarblip = mycar.AttachBlip()
                 findedcar = "Finded Car"
                 findcar += 1

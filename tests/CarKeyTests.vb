@@ -43,6 +43,11 @@ Public Class CarKeyTests
         Pad(4)
         Assert.Equal(DoorLock.None, car.DoorLock)
         Assert.Matches(hazards & "message: Doors >UnLocked<", Printed())
+        Player.Position = New Vector3(20, 0, 0)
+        Press(Keys.E)
+        For Each sound In {"lock_alarm.wav", "lock_doors.wav"}
+            File.Open(Path.Combine("scripts", "CarKeyAlarm", "sound", sound), FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
+        Next
     End Sub
 
     <Fact>
@@ -84,6 +89,9 @@ Public Class CarKeyTests
         Dim shown = Printed()
         Assert.Matches($"{car}: blip attached\s+message: >Finding<.*\s+message: Car <Finded>.*\s+message: <Location> Set in Map\s+blip: icon Car\s+blip: name Finded Car", shown)
         Assert.DoesNotContain("draw text", shown)
+        Player.Position = New Vector3(3, 1, 0)
+        Frame()
+        Assert.Matches("blip removed\s+message: Car finded", Printed())
     End Sub
 
     <Fact>
