@@ -401,44 +401,37 @@ Public Class Car_key_CalnoVia
             ' holding a button does not repeat the action.
             If (Native.Function.Call(Of Boolean)("IS_USING_CONTROLLER")) Then
 
-                Dim UIButtonX As Boolean = CBool(Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 4}))
-                If UIButtonX Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 4}) Then
                     Lockcar()
                 End If
 
-                Dim UIButtonY As Boolean = CBool(Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 14}))
-                If UIButtonY Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 14}) Then
                     findmycar()
                 End If
 
-                Dim UIButtonZ As Boolean = CBool(Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 15}))
-                If UIButtonZ Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 15}) Then
                     engineon()
                 End If
 
 
                 ' Unlike the Up key, the pad opens the menu even when no car exists.
-                Dim UIButtonUp As Boolean = CBool(Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 8}))
-                If UIButtonUp Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 8}) Then
                     If Player.Character.Weapons.Current = Weapon.Melee_PoolCue Then
                         phoneout = 1
                     End If
                 End If
 
 
-                Dim UIButtonDown As Boolean = CBool(Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 9}))
-                If UIButtonDown Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 9}) Then
                     phoneout = 0
                 End If
 
 
-                Dim UIButtonV As Boolean = CBool(Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 16}))
-                If UIButtonV Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 16}) Then
                     explodecar()
                 End If
 
-                Dim UIButtonR1 As Boolean = CBool(Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 6}))
-                If UIButtonR1 Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 6}) Then
 
                     If phoneout = 1 Then
                         If closedcover = False Then
@@ -451,8 +444,7 @@ Public Class Car_key_CalnoVia
                     End If
                 End If
 
-                Dim UIButtonL As Boolean = CBool(Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 18}))
-                If UIButtonL Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 18}) Then
 
                     If phoneout = 1 Then
                         If Exists(mycar) Then
