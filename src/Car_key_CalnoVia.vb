@@ -104,7 +104,7 @@ Public Class Car_key_CalnoVia
     ''' place of any current one.
     ''' </summary>
     Private Sub msgEX(ByVal smsg As String, ByVal duracao As Integer)
-        Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", New Parameter() {"STRING", smsg, duracao, 1})
+        Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", "STRING", smsg, duracao, 1)
     End Sub
 
     ''' <summary>
@@ -168,7 +168,7 @@ Public Class Car_key_CalnoVia
                             ' all doors close. roofstate 1 tells the unlock branch to run the
                             ' reverse steps.
                             If closedcover = True Then
-                                Native.Function.Call("OPEN_CAR_DOOR", New Parameter() {mycar, Hood})
+                                Native.Function.Call("OPEN_CAR_DOOR", mycar, Hood)
 
 
                                 Wait(200)
@@ -207,15 +207,15 @@ Public Class Car_key_CalnoVia
                             ' roofstate is 1 only after a lock done with closedcover set. The
                             ' unlock then reopens RRdoor and LRdoor and clears the flag.
                             If roofstate = 1 Then
-                                Native.Function.Call("OPEN_CAR_DOOR", New Parameter() {mycar, Hood})
+                                Native.Function.Call("OPEN_CAR_DOOR", mycar, Hood)
                                 Wait(300)
 
 
                                 Wait(100)
 
                                 mycar.CloseAllDoors()
-                                Native.Function.Call("OPEN_CAR_DOOR", New Parameter() {mycar, RRdoor})
-                                Native.Function.Call("OPEN_CAR_DOOR", New Parameter() {mycar, LRdoor})
+                                Native.Function.Call("OPEN_CAR_DOOR", mycar, RRdoor)
+                                Native.Function.Call("OPEN_CAR_DOOR", mycar, LRdoor)
                                 roofstate = 0
                             End If
                             msgEX("Doors >UnLocked<", 2000)
@@ -401,37 +401,37 @@ Public Class Car_key_CalnoVia
             ' holding a button does not repeat the action.
             If (Native.Function.Call(Of Boolean)("IS_USING_CONTROLLER")) Then
 
-                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 4}) Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", 0, 4) Then
                     Lockcar()
                 End If
 
-                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 14}) Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", 0, 14) Then
                     findmycar()
                 End If
 
-                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 15}) Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", 0, 15) Then
                     engineon()
                 End If
 
 
                 ' Unlike the Up key, the pad opens the menu even when no car exists.
-                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 8}) Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", 0, 8) Then
                     If Player.Character.Weapons.Current = Weapon.Melee_PoolCue Then
                         phoneout = 1
                     End If
                 End If
 
 
-                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 9}) Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", 0, 9) Then
                     phoneout = 0
                 End If
 
 
-                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 16}) Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", 0, 16) Then
                     explodecar()
                 End If
 
-                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 6}) Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", 0, 6) Then
 
                     If phoneout = 1 Then
                         If closedcover = False Then
@@ -444,7 +444,7 @@ Public Class Car_key_CalnoVia
                     End If
                 End If
 
-                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", New Parameter() {0, 18}) Then
+                If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", 0, 18) Then
 
                     If phoneout = 1 Then
                         If Exists(mycar) Then
@@ -466,7 +466,7 @@ Public Class Car_key_CalnoVia
     Private Sub console_CMD(sender As Object, e As ConsoleEventArgs)
 
         If e.Command = "carkey" Then
-            Native.Function.Call("GIVE_WEAPON_TO_CHAR", New Parameter() {Player.Character, Weapon.Melee_PoolCue, 1, 1})
+            Native.Function.Call("GIVE_WEAPON_TO_CHAR", Player.Character, Weapon.Melee_PoolCue, 1, 1)
         End If
 
     End Sub
