@@ -128,8 +128,7 @@ Public Class Car_key_CalnoVia
         If Exists(mycar) Then
             If Not Player.Character.isInVehicle Then
                 If Player.Character.Weapons.Current = Weapon.Melee_PoolCue Then
-                    Dim carLock As Vector3 = Player.Character.Position
-                    If carLock.DistanceTo(mycarpos) < 10.0F Then
+                    If Player.Character.Position.DistanceTo(mycarpos) < 10.0F Then
                         ' Turning first and waiting 300 ms lets the key animation play facing the
                         ' car.
                         Player.Character.Task.TurnTo(mycarpos)
@@ -381,15 +380,11 @@ Public Class Car_key_CalnoVia
                 End If
             End If
 
-            ' gpsout is 1 only while findcar is 1 or 2, that is between a find and arriving at the
-            ' car.
-            Dim gpsout = If(findcar < 3 AndAlso findcar > 0, 1, 0)
-            If gpsout Then
-                Dim carGps = Player.Character.Position
-
+            ' findcar is 1 or 2 only between a find and arriving at the car.
+            If findcar < 3 AndAlso findcar > 0 Then
                 ' Within 2 units of mycarpos the blip is removed and findcar is reset, so the next
                 ' find replays the full message sequence.
-                If carGps.DistanceTo(mycarpos) < 2.0F Then
+                If Player.Character.Position.DistanceTo(mycarpos) < 2.0F Then
                     mycarblip.Delete()
                     msgEX("Car finded", 2000)
                     findcar = 0
@@ -473,9 +468,8 @@ Public Class Car_key_CalnoVia
 
     Private Sub GraphicsEventHandler(ByVal sender As Object, ByVal e As GTA.GraphicsEventArgs)
 
-        Dim lockcircleDraw = Player.Character.Position
         ' The lock icon is drawn only while locked and within 10 units of the stored mycarpos.
-        If lockcircleDraw.DistanceTo(mycarpos) < 10.0F Then
+        If Player.Character.Position.DistanceTo(mycarpos) < 10.0F Then
             If lockIO = 1 Then
                 e.Graphics.DrawSprite(lockindicator, 60, 50, 50, 50, 0, System.Drawing.Color.FromArgb(150, 255, 255, 255))
             End If
