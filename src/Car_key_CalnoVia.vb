@@ -339,7 +339,7 @@ Public Class Car_key_CalnoVia
                         closedcover = True
 
                     ElseIf closedcover = True Then
-                        closedcover = (False)
+                        closedcover = False
                     End If
                 End If
             End If
@@ -394,7 +394,7 @@ Public Class Car_key_CalnoVia
             ' the engine. 8 and 9 d-pad open and close the menu, 16 A explodes, 6 right bumper
             ' toggles the roof, 18 left stick deletes. JUST_PRESSED fires once per press, so
             ' holding a button does not repeat the action.
-            If (Native.Function.Call(Of Boolean)("IS_USING_CONTROLLER")) Then
+            If Native.Function.Call(Of Boolean)("IS_USING_CONTROLLER") Then
 
                 If Native.Function.Call(Of Boolean)("IS_BUTTON_JUST_PRESSED", 0, 4) Then
                     Lockcar()
@@ -433,7 +433,7 @@ Public Class Car_key_CalnoVia
                             closedcover = True
                             msgEX("Auto close roof active", 2000)
                         ElseIf closedcover = True Then
-                            closedcover = (False)
+                            closedcover = False
                             msgEX("Auto close roof Deactived", 2000)
                         End If
                     End If
