@@ -116,8 +116,8 @@ Public Class Car_key_CalnoVia
     Private Sub Lockcar()
         Dim alarmFile = New WaveFileReader(".\scripts\CarKeyAlarm\sound\lock_alarm.wav")
         Dim doorsFile = New WaveFileReader(".\scripts\CarKeyAlarm\sound\lock_doors.wav")
-        Dim loopStream = New WaveChannel32(alarmFile)
-        Dim loopStream2 = New WaveChannel32(doorsFile)
+        Dim alarmStream = New WaveChannel32(alarmFile)
+        Dim doorsStream = New WaveChannel32(doorsFile)
         Dim soloutput = New DirectSoundOut()
         Dim soloutput2 = New DirectSoundOut()
 
@@ -140,8 +140,8 @@ Public Class Car_key_CalnoVia
                         If lockIO = 0 Then
                             lockIO = 1
                             mycar.DoorLock = DoorLock.ImpossibleToOpen
-                            loopStream.Volume = 0.6F
-                            soloutput.Init(loopStream)
+                            alarmStream.Volume = 0.6F
+                            soloutput.Init(alarmStream)
                             Wait(10)
                             soloutput.Play()
                             ' Hazards go on 300 ms, off 153+147 = 300 ms, then on 300 ms. The
@@ -156,8 +156,8 @@ Public Class Car_key_CalnoVia
                             mycar.HazardLightsOn = True
                             Wait(300)
                             mycar.HazardLightsOn = False
-                            loopStream2.Volume = 0.6F
-                            soloutput2.Init(loopStream2)
+                            doorsStream.Volume = 0.6F
+                            soloutput2.Init(doorsStream)
                             Wait(10)
                             soloutput2.Play()
                             Wait(453)
@@ -179,8 +179,8 @@ Public Class Car_key_CalnoVia
                             msgEX("Doors <Locked>", 2000)
                         Else
                             mycar.DoorLock = DoorLock.None
-                            loopStream.Volume = 0.6F
-                            soloutput.Init(loopStream)
+                            alarmStream.Volume = 0.6F
+                            soloutput.Init(alarmStream)
                             Wait(10)
                             soloutput.Play()
                             mycar.HazardLightsOn = True
@@ -193,8 +193,8 @@ Public Class Car_key_CalnoVia
                             mycar.HazardLightsOn = True
                             Wait(300)
                             mycar.HazardLightsOn = False
-                            loopStream2.Volume = 0.6F
-                            soloutput2.Init(loopStream2)
+                            doorsStream.Volume = 0.6F
+                            soloutput2.Init(doorsStream)
                             Wait(10)
                             soloutput2.Play()
                             Wait(453)
@@ -226,8 +226,8 @@ Public Class Car_key_CalnoVia
         ' Each press opens both wave files: release them, and the outputs on an early exit.
         soloutput.Dispose()
         soloutput2.Dispose()
-        loopStream.Dispose()
-        loopStream2.Dispose()
+        alarmStream.Dispose()
+        doorsStream.Dispose()
     End Sub
 
     ''' <summary>
